@@ -26,13 +26,13 @@ Public Class AddInManager
 
             Dim XML As System.Xml.XmlTextWriter = Nothing
 
-            ' True writes into the machine-wide folder for that version. False writes into the
-            ' current user's roaming plug-in folder. Both paths end in "\" so the file name can be
-            ' appended directly.
+            ' True writes into the machine-wide folder for that version (under C:\ProgramData on
+            ' Windows, /usr/share under Mono). False writes into the current user's roaming plug-in
+            ' folder. Both paths end in a separator so the file name can be appended directly.
             If AllUserPath Then _
-                AddinFilePath = "C:\ProgramData\Autodesk\Inventor " & Inventorversion & "\Addins\" _
+                AddinFilePath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Autodesk", "Inventor " & Inventorversion, "Addins") & Path.DirectorySeparatorChar _
              Else _
-                AddinFilePath = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Autodesk\ApplicationPlugins\"
+                AddinFilePath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Autodesk", "ApplicationPlugins") & Path.DirectorySeparatorChar
 
 
             ' The check runs before the old manifest is deleted, so a missing DLL leaves any
@@ -84,16 +84,17 @@ Public Class AddInManager
     End Sub
 
     ''' <summary>
-    ''' Splits on "\". True returns the folder without a trailing "\", and False returns the last
-    ''' segment. Errors are suppressed, so the result is whatever was assigned before a failure.
+    ''' Splits on the platform's separator. True returns the folder without a trailing separator,
+    ''' and False returns the last segment. Errors are suppressed, so the result is whatever was
+    ''' assigned before a failure.
     ''' </summary>
     Private Shared Function GetPathfromString(ByVal FullName As String, ByVal Path As Boolean) As String
         On Error Resume Next
-        Dim data() As String = Split(FullName, "\")
+        Dim data() As String = Split(FullName, IO.Path.DirectorySeparatorChar)
         Dim Filename As String = data(UBound(data))
         ReDim Preserve data(UBound(data) - 1)
         If Path Then
-            GetPathfromString = Join(data, "\")
+            GetPathfromString = Join(data, IO.Path.DirectorySeparatorChar)
         Else
             GetPathfromString = Filename
         End If
@@ -122,9 +123,9 @@ Public Class AddInManager
 
             Dim XmlDoc As System.Xml.XmlDocument = Nothing
             Dim Classidvar As String = Nothing
-            Dim allusersadinfoldr As String = "C:\ProgramData\Autodesk\"
+            Dim allusersadinfoldr As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Autodesk") & Path.DirectorySeparatorChar
 
-            Dim currentuseradfilesfld As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Autodesk\ApplicationPlugins\"
+            Dim currentuseradfilesfld As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Autodesk", "ApplicationPlugins") & Path.DirectorySeparatorChar
             ' A missing folder makes GetFiles throw, and the exception reaches the caller.
             Dim MyFiles() As String = System.IO.Directory.GetFiles(allusersadinfoldr, "*.addin", SearchOption.AllDirectories)
             Dim filen As String

@@ -26,7 +26,7 @@ Public Class Form1
 
 
         Dim X As New XMLSettings.XMLSettings
-        AddinFullPath = Helper.GetPathfromString(Reflection.Assembly.GetExecutingAssembly.Location, True) & "\" & X.GetValue("ASSEMBLEY", "AssemblyFileName")
+        AddinFullPath = Helper.GetPathfromString(Reflection.Assembly.GetExecutingAssembly.Location, True) & Path.DirectorySeparatorChar & X.GetValue("ASSEMBLEY", "AssemblyFileName")
         ClassID = X.GetValue("ASSEMBLEY", "ClassID")
         DisplayName = X.GetValue("ASSEMBLEY", "DisplayName")
         Description = X.GetValue("ASSEMBLEY", "Description")
@@ -56,7 +56,7 @@ Public Class Form1
 
             ' Writes only when the DLL exists and the add-ins folder for that version already
             ' exists. Otherwise it quietly does nothing.
-            If File.Exists(AddinFullPath) AndAlso Directory.Exists("C:\ProgramData\Autodesk\Inventor " & Version & "\Addins\") Then
+            If File.Exists(AddinFullPath) AndAlso Directory.Exists(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Autodesk", "Inventor " & Version, "Addins")) Then
 
                 Try
 

@@ -143,13 +143,13 @@ Public Class Helper
         Dim Pname As String
         Dim tstring() As String
         Dim Rname As String
-        ' Splits on backslash only: "C:\a\b.xml" gives "C:\a" when Path is True and "b.xml" when
-        ' False. A name without a backslash gives an empty path.
-        tstring = Split(FullName, "\")
+        ' Splits on the platform's separator only ("\" on Windows): "C:\a\b.xml" gives "C:\a" when
+        ' Path is True and "b.xml" when False. A name without a separator gives an empty path.
+        tstring = Split(FullName, IO.Path.DirectorySeparatorChar)
         Rname = tstring(UBound(tstring))
         ReDim Preserve tstring(UBound(tstring) - 1)
         If Path = True Then
-            Pname = Join(tstring, "\")
+            Pname = Join(tstring, IO.Path.DirectorySeparatorChar)
             Return Pname
         Else
             Pname = Rname

@@ -152,7 +152,7 @@ Public Class XMLSettings
 
             ' Config.xml sits in the folder of this library's assembly, not the calling
             ' application's.
-            xmlPath = path & "\Config.xml"
+            xmlPath = path & IO.Path.DirectorySeparatorChar & "Config.xml"
 
 
             If My.Computer.FileSystem.FileExists(xmlPath) = False Then
@@ -215,7 +215,7 @@ Public Class XMLSettings
 
             Dim path As String = Helper.GetPathfromString(System.Reflection.Assembly.GetExecutingAssembly.Location, True)
 
-            xmlPath = path & "\Config.xml"
+            xmlPath = path & IO.Path.DirectorySeparatorChar & "Config.xml"
 
             If My.Computer.FileSystem.FileExists(xmlPath) = False Then
 
@@ -397,7 +397,7 @@ Public Class XMLSettings
                 ReDim GetElementNames(Rootnode.ChildNodes.Count - 1)
 
                 For i As Integer = 0 To Rootnode.ChildNodes.Count - 1
-                    GetElementNames(i) = Rootnode.ChildNodes(i).Name
+                    GetElementNames.SetValue(Rootnode.ChildNodes(i).Name, i)
                 Next
             End If
         Else
@@ -405,7 +405,7 @@ Public Class XMLSettings
                 ReDim GetElementNames(AlterRootnode.ChildNodes.Count - 1)
 
                 For i As Integer = 0 To AlterRootnode.ChildNodes.Count - 1
-                    GetElementNames(i) = AlterRootnode.ChildNodes(i).Name
+                    GetElementNames.SetValue(AlterRootnode.ChildNodes(i).Name, i)
                 Next
             End If
         End If
