@@ -111,6 +111,7 @@ Public Class XMLSettingsTests
         Assert.Equal("3.5", Helper.Dbl2Str(3.5))
         Assert.Equal("2", Helper.Dbl2Str(2.5, 0))
         Assert.Equal("4", Helper.Dbl2Str(3.5, 0))
+        Assert.Equal("3.14", Helper.Dbl2Str(3.14159, 2))
     End Sub
 
     <Fact>

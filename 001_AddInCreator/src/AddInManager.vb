@@ -154,7 +154,13 @@ Public Class AddInManager
                 XmlDoc = New System.Xml.XmlDocument()
                 XmlDoc.XmlResolver = Nothing
                 XmlDoc.Load(element)
-                Classidvar = XmlDoc.SelectSingleNode("Addin").SelectSingleNode("ClassId").InnerText
+                Try
+                    Classidvar = XmlDoc.SelectSingleNode("Addin").SelectSingleNode("ClassId").InnerText
+
+                Catch e
+
+                End Try
+
                 If Classidvar = ClassID Then Return element
                 XmlDoc = Nothing
 

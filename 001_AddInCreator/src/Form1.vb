@@ -42,7 +42,8 @@ Public Class Form1
 
     Public Sub Meldung(text As String)
         Label1.Text = text
-        ' Repaints the label at once, because the Shown handler ends the process right after.
+        ' Repaints the label at once, because the Shown handler then shows the message and ends the
+        ' process.
         Application.DoEvents()
 
     End Sub
@@ -65,6 +66,7 @@ Public Class Form1
 
                 Catch ex As Exception
                     Meldung("Inventor-Addin konnte nicht erstellt werden" & vbCrLf & ex.Message)
+                    MessageBox.Show(Label1.Text)
 
                 End Try
             End If

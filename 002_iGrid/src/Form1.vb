@@ -29,9 +29,8 @@ Public Class Form1
     Sub AddToFavArray(ByVal name As String)
         Try
 
-            ' The check is a substring test on the joined list, so a name that appears anywhere
-            ' inside it, even as part of another favorite, is not added again.
-            If Not Join(General.FavArray, "_").ToString.Contains(name) Then
+            ' Only a name that is already a whole favorite is not added again.
+            If General.FavArray Is Nothing OrElse Not General.FavArray.Contains(name) Then
                 Dim i As Integer
                 Try
                     ' If the favorites array is not yet allocated, GetUpperBound throws and the
@@ -101,9 +100,10 @@ Public Class Form1
                     End If
                 Next
             End If
-            ' Inside the Try, so after an exception the dialog stays open without a message.
+            ' Inside the Try, so after an exception the dialog stays open and shows the error.
             Me.Close()
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
 
         End Try
     End Sub

@@ -39,7 +39,7 @@ Public Class Helper
                 ' Swapping a comma for a point keeps the text the same under cultures with a comma
                 ' decimal separator, so 3,5 becomes "3.5".
                 strReturn = d.ToString.Replace(",", ".")
-            ElseIf Digits = 0 Then
+            ElseIf Digits >= 0 Then
                 ' Math.Round rounds halves to even by default, so 2.5 gives "2" and 3.5 gives "4".
                 strReturn = Math.Round(d, Digits).ToString.Replace(",", ".")
             End If

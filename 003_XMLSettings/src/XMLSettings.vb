@@ -137,13 +137,14 @@ Public Class XMLSettings
         Catch ex As Exception
             Throw (ex)
         End Try
-        ' Runs even when nothing was created, so every construction rewrites the main file and
-        ' needs write access to it.
-        Save()
+        ' Runs only when the file was created here, so reading an existing file needs no write
+        ' access to it.
+        If Not blnExisted Then Save()
     End Sub
 
     Public Sub New(ByVal AssemblyFileName As String, ByVal ClassID As String, ByVal DisplayName As String, ByVal Description As String, ByVal Version As String)
 
+        Dim blnExisted As Boolean = True
         Try
 
             Dim xmlwriter As XmlTextWriter = Nothing
@@ -189,6 +190,7 @@ Public Class XMLSettings
 
                 ' Write end document
                 xmlwriter.Close()
+                blnExisted = False
 
             End If
 
@@ -204,11 +206,12 @@ Public Class XMLSettings
         Catch ex As Exception
             Throw (ex)
         End Try
-        Save()
+        If Not blnExisted Then Save()
     End Sub
 
     Public Sub New()
 
+        Dim blnExisted As Boolean = True
         Try
 
             Dim xmlwriter As XmlTextWriter = Nothing
@@ -239,6 +242,7 @@ Public Class XMLSettings
 
                 ' Write end document
                 xmlwriter.Close()
+                blnExisted = False
 
 
             End If
@@ -255,7 +259,7 @@ Public Class XMLSettings
         Catch ex As Exception
             Throw (ex)
         End Try
-        Save()
+        If Not blnExisted Then Save()
     End Sub
 
     'Eine Xmlchild mit dementsprechendem Auswahlkriterien suchen
