@@ -140,36 +140,33 @@ Public Class Helper
 
     Public Shared Function GetPathfromString(ByVal FullName As String, ByVal Path As Boolean) As String
         On Error Resume Next
-        Dim Pname As String
-        Dim tstring() As String
-        Dim Rname As String
+        Dim Parts() As String
+        Dim FileName As String
         ' Splits on the platform's separator only ("\" on Windows): "C:\a\b.xml" gives "C:\a" when
         ' Path is True and "b.xml" when False. A name without a separator gives an empty path.
-        tstring = Split(FullName, IO.Path.DirectorySeparatorChar)
-        Rname = tstring(UBound(tstring))
-        ReDim Preserve tstring(UBound(tstring) - 1)
+        Parts = Split(FullName, IO.Path.DirectorySeparatorChar)
+        FileName = Parts(UBound(Parts))
+        ReDim Preserve Parts(UBound(Parts) - 1)
         If Path = True Then
-            Pname = Join(tstring, IO.Path.DirectorySeparatorChar)
-            Return Pname
+            Return Join(Parts, IO.Path.DirectorySeparatorChar)
         Else
-            Pname = Rname
-            Return Pname
+            Return FileName
         End If
     End Function
 
     Public Shared Sub ErrLog(ByVal ex As Exception)
         ' Every failure inside is swallowed, so a logging error never reaches the caller.
         Try
-            Dim Err As String = String.Empty
+            Dim LogText As String = String.Empty
             ' The log sits beside the assembly with .dll or .exe replaced by .err, for example
             ' Lib.dll writes Lib.err. Each call appends.
             Dim LogFile As String = System.Reflection.Assembly.GetExecutingAssembly.Location.Replace(".dll", ".err").Replace(".exe", ".err")
-            Dim er As StreamWriter
+            Dim LogWriter As StreamWriter
 
-            Err = Date.Now.ToString & Chr(13) & Chr(10) & ex.Message & Chr(13) & Chr(10) & ex.StackTrace & Chr(13) & Chr(10) & Chr(13) & Chr(10)
-            er = New StreamWriter(LogFile, True)
-            er.Write(Err)
-            er.Close()
+            LogText = Date.Now.ToString & vbCrLf & ex.Message & vbCrLf & ex.StackTrace & vbCrLf & vbCrLf
+            LogWriter = New StreamWriter(LogFile, True)
+            LogWriter.Write(LogText)
+            LogWriter.Close()
         Catch
             'Keine Fehlerbehandlung bei Fehler in Fehlerbehandlung
         End Try
@@ -179,12 +176,12 @@ Public Class Helper
         Try
 
             Dim LogFile As String = System.Reflection.Assembly.GetExecutingAssembly.Location.Replace(".dll", ".err").Replace(".exe", ".err")
-            Dim er As System.IO.StreamWriter = Nothing
+            Dim LogWriter As System.IO.StreamWriter = Nothing
 
             text = Date.Now.ToString & vbCrLf & text & vbCrLf & vbCrLf
-            er = New System.IO.StreamWriter(LogFile, True)
-            er.Write(text)
-            er.Close()
+            LogWriter = New System.IO.StreamWriter(LogFile, True)
+            LogWriter.Write(text)
+            LogWriter.Close()
 
         Catch
             'Keine Fehlerbehandlung bei Fehler in Fehlerbehandlung
