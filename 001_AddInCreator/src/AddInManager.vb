@@ -122,46 +122,46 @@ Public Class AddInManager
         Try
 
             Dim XmlDoc As System.Xml.XmlDocument = Nothing
-            Dim Classidvar As String = Nothing
-            Dim allusersadinfoldr As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Autodesk") & Path.DirectorySeparatorChar
+            Dim FileClassID As String = Nothing
+            Dim AllUsersAutodeskFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Autodesk") & Path.DirectorySeparatorChar
 
-            Dim currentuseradfilesfld As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Autodesk", "ApplicationPlugins") & Path.DirectorySeparatorChar
+            Dim CurrentUserAddInFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Autodesk", "ApplicationPlugins") & Path.DirectorySeparatorChar
             ' A missing folder makes GetFiles throw, and the exception reaches the caller.
-            Dim MyFiles() As String = System.IO.Directory.GetFiles(allusersadinfoldr, "*.addin", SearchOption.AllDirectories)
-            Dim filen As String
+            Dim MyFiles() As String = System.IO.Directory.GetFiles(AllUsersAutodeskFolder, "*.addin", SearchOption.AllDirectories)
+            Dim AllUsersFile As String
             Dim e As Exception
-            For Each filen In MyFiles
+            For Each AllUsersFile In MyFiles
                 XmlDoc = New System.Xml.XmlDocument()
                 ' Stops the loader from fetching external resources referenced by the manifest.
                 XmlDoc.XmlResolver = Nothing
-                XmlDoc.Load(filen)
+                XmlDoc.Load(AllUsersFile)
                 Try
-                    Classidvar = XmlDoc.SelectSingleNode("Addin").SelectSingleNode("ClassId").InnerText
+                    FileClassID = XmlDoc.SelectSingleNode("Addin").SelectSingleNode("ClassId").InnerText
 
                 Catch e
 
                 End Try
 
-                If Classidvar = ClassID Then Return filen
+                If FileClassID = ClassID Then Return AllUsersFile
                 XmlDoc = Nothing
 
             Next
 
-            Classidvar = String.Empty
-            MyFiles = System.IO.Directory.GetFiles(currentuseradfilesfld, "*.addin", SearchOption.AllDirectories)
-            Dim element As String
-            For Each element In MyFiles
+            FileClassID = String.Empty
+            MyFiles = System.IO.Directory.GetFiles(CurrentUserAddInFolder, "*.addin", SearchOption.AllDirectories)
+            Dim CurrentUserFile As String
+            For Each CurrentUserFile In MyFiles
                 XmlDoc = New System.Xml.XmlDocument()
                 XmlDoc.XmlResolver = Nothing
-                XmlDoc.Load(element)
+                XmlDoc.Load(CurrentUserFile)
                 Try
-                    Classidvar = XmlDoc.SelectSingleNode("Addin").SelectSingleNode("ClassId").InnerText
+                    FileClassID = XmlDoc.SelectSingleNode("Addin").SelectSingleNode("ClassId").InnerText
 
                 Catch e
 
                 End Try
 
-                If Classidvar = ClassID Then Return element
+                If FileClassID = ClassID Then Return CurrentUserFile
                 XmlDoc = Nothing
 
             Next
