@@ -25,12 +25,12 @@ Public Class Form1
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
 
-        Dim X As New XMLSettings.XMLSettings
-        AddinFullPath = Helper.GetPathfromString(Reflection.Assembly.GetExecutingAssembly.Location, True) & Path.DirectorySeparatorChar & X.GetValue("ASSEMBLEY", "AssemblyFileName")
-        ClassID = X.GetValue("ASSEMBLEY", "ClassID")
-        DisplayName = X.GetValue("ASSEMBLEY", "DisplayName")
-        Description = X.GetValue("ASSEMBLEY", "Description")
-        Version = X.GetValue("ASSEMBLEY", "Version")
+        Dim Config As New XMLSettings.XMLSettings
+        AddinFullPath = Helper.GetPathfromString(Reflection.Assembly.GetExecutingAssembly.Location, True) & Path.DirectorySeparatorChar & Config.GetValue("ASSEMBLEY", "AssemblyFileName")
+        ClassID = Config.GetValue("ASSEMBLEY", "ClassID")
+        DisplayName = Config.GetValue("ASSEMBLEY", "DisplayName")
+        Description = Config.GetValue("ASSEMBLEY", "Description")
+        Version = Config.GetValue("ASSEMBLEY", "Version")
 
 
     End Sub
